@@ -119,7 +119,7 @@ BOOLEAN HidD_GetNumInputBuffers(int handle, unsigned *number) {
 }
 
 BOOLEAN HidD_SetNumInputBuffers(int handle, unsigned number) {
-    if (!open_handle(handle) || number < 2 || number > 512) return 0;
+    if (!open_handle(handle)) return 0;
     input_buffers[handle] = number;
     return 1;
 }
@@ -186,7 +186,8 @@ BOOL SetupDiDestroyDeviceInfoList(device_list *list) {
 /* user32.dll: a notification handle is 1 + the index of its watch. */
 
 typedef struct { char *folder; unsigned long window; Display *display; int inotify; volatile int stop; pthread_t thread; } watch;
-static watch watches[16];
+#define WATCHES 16
+static watch watches[WATCHES];
 
 /* Messages carry lParam in 32 bits, so the DEV_BROADCAST_DEVICEINTERFACE they point to lies in
  * slots of one mapping below 2 GiB; a slot is reused only after SLOTS later messages. */
@@ -228,7 +229,7 @@ static void release(watch *w) {
 }
 
 BOOL UnregisterDeviceNotification(uintptr_t handle) {
-    if (handle < 1 || handle > 16 || !watches[handle - 1].folder) return 0;
+    if (handle < 1 || handle > WATCHES || !watches[handle - 1].folder) return 0;
     watches[handle - 1].stop = 1;
     pthread_join(watches[handle - 1].thread, NULL);
     release(&watches[handle - 1]);
@@ -238,12 +239,12 @@ BOOL UnregisterDeviceNotification(uintptr_t handle) {
 uintptr_t RegisterDeviceNotificationA(unsigned long window, void *filter, unsigned flags) {
     const char *folder = getenv("HID_DEVICES");
     int i = 0;
-    while (i < 16 && watches[i].folder) i++;
+    while (i < WATCHES && watches[i].folder) i++;
     if (!broadcasts) {
         broadcasts = mmap((void *)0x10000000, SLOTS * SLOT_SIZE, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
         if (broadcasts == MAP_FAILED) broadcasts = NULL;
     }
-    if (i == 16 || !folder || !broadcasts) return 0;
+    if (i == WATCHES || !folder || !broadcasts) return 0;
     watch *w = &watches[i];
     w->folder = strdup(folder);
     w->window = window;

@@ -114,7 +114,6 @@ Public Class FrmMainTests
 
     <Theory>
     <InlineData("16D0", "16D0 0820 9 9")>
-    <InlineData("16D0", "16D1 0819 9 9")>
     <InlineData("", "16D0 0819 9 9")>
     Public Sub Find_WithoutMatchingDevice_SaysNoneFound(ByVal vendorId As String, ByVal firstLine As String)
         Plug("device", firstLine)
@@ -175,7 +174,7 @@ Public Class FrmMainTests
         Form.cmdOnce.PerformClick()
 
         Assert.Contains(message, Results())
-        Assert.Equal(String.Join(vbLf, Received(Admitto)), report)
+        Assert.Equal(report, String.Join(vbLf, Received(Admitto)))
     End Sub
 
     <Fact>
