@@ -125,7 +125,7 @@ Friend Class frmMain
                     frmMy.MyDeviceDetected = False
                 Else
                     ' For a removal that does not match MyDevicePathName, the handles are
-                    ' closed as well, but MyDeviceDetected is left unchanged.
+                    ' closed as well, so the next ReadAndWriteToDevice runs FindTheHid again.
                     If (HIDHandle <> 0) Then
                         FileIOApiDeclarations.CloseHandle(HIDHandle)
                     End If
@@ -135,7 +135,11 @@ Friend Class frmMain
                     If (WriteHandle <> 0) Then
                         FileIOApiDeclarations.CloseHandle(WriteHandle)
                     End If
+                    frmMy.MyDeviceDetected = False
                 End If
+                HIDHandle = 0
+                ReadHandle = 0
+                WriteHandle = 0
             End If
             ' Runs after both arrival and removal, and also for other WM_DEVICECHANGE codes.
             ScrollToBottomOfListBox()
@@ -264,6 +268,8 @@ Friend Class frmMain
 
             'Register to receive device notifications.
             If (MyDeviceDetected) Then
+                ' Ends the registration of an earlier search before a new one is made.
+                MyDeviceManagement.StopReceivingDeviceNotifications(DeviceNotificationHandle)
                 ' This uses frmMy.Handle, so frmMy must already be set; frmMain_Load sets it.
                 Dim Result2 As Boolean = MyDeviceManagement.RegisterForDeviceNotifications(MyDevicePathName, frmMy.Handle, HidGuid, DeviceNotificationHandle)
                 MyHID.Capabilities = MyHID.GetDeviceCapabilities(HIDHandle)
@@ -358,6 +364,12 @@ Friend Class frmMain
             If (MyDeviceDetected = True) Then
                 'The device is present.
                 MyDeviceManagement.StopReceivingDeviceNotifications(DeviceNotificationHandle)
+                FileIOApiDeclarations.CloseHandle(HIDHandle)
+                FileIOApiDeclarations.CloseHandle(ReadHandle)
+                FileIOApiDeclarations.CloseHandle(WriteHandle)
+                HIDHandle = 0
+                ReadHandle = 0
+                WriteHandle = 0
             End If
 
             ' The next ReadAndWriteToDevice then searches again with the current vendor ID.
@@ -494,19 +506,21 @@ Friend Class frmMain
                     ScrollToBottomOfListBox()
 
                     ' cmdOnce was disabled at the start of the click. It is enabled again
-                    ' here, at the no-device path in FindTheHid, or through AccessForm
-                    ' "EnableCmdOnce".
+                    ' here, in the two failure branches below, at the no-device path in
+                    ' FindTheHid, or through AccessForm "EnableCmdOnce".
                     cmdOnce.Enabled = True
                 Else
                     lstResults.Items.Add("") 'VALNEMEX result messages to the ListBox lstResults
                     lstResults.Items.Add("Fehler beim Übertragen der Parameter an den ADMITTO.")
                     lstResults.Items.Add("Der ADMITTO unterstützt kein USB Input report.")
+                    cmdOnce.Enabled = True
                 End If
             Else
                 lstResults.Items.Add("") 'VALNEMEX result messages to the ListBox lstResults
                 lstResults.Items.Add("Die Konfiguration über den Steuerkanal ist fehlgeschlagen.")
                 lstResults.Items.Add("Das Gerät ist möglicherweise als System Keyboard ohne Steuerkanal konfiguriert.")
                 lstResults.Items.Add("")
+                cmdOnce.Enabled = True
 
             End If
             ScrollToBottomOfListBox() 'VALNEMEX

@@ -68,7 +68,8 @@ int CreateFileA(const char *path, unsigned access, unsigned share, void *securit
     return handle;
 }
 
-BOOL CloseHandle(int handle) { return close(handle) == 0; }
+/* As on Windows, 0 is no handle: closing it fails and leaves the process's fd 0 open. */
+BOOL CloseHandle(int handle) { return handle != 0 && close(handle) == 0; }
 
 /* HID.dll */
 

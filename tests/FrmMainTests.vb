@@ -175,6 +175,7 @@ Public Class FrmMainTests
 
         Assert.Contains(message, Results())
         Assert.Equal(report, String.Join(vbLf, Received(Admitto)))
+        Assert.True(Form.cmdOnce.Enabled)
     End Sub
 
     <Fact>
@@ -208,15 +209,17 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub UnplugAnotherDevice_IsNotTold()
+    Public Sub UnplugAnotherDevice_IsNotToldAndSendStillReachesTheAdmitto()
         Dim Mouse As String = Plug("a-mouse", "046D C52B 8 0")
-        Plug("b-admitto", "16D0 0819 9 9")
+        Dim Admitto As String = Plug("b-admitto", "16D0 0819 9 9")
         Form.cmdFindDevice.PerformClick()
 
         File.Delete(Mouse)
 
         Assert.False(WaitFor("ADMITTO wurde entfernt.", 1, 1))
         Assert.True(Form.cmdOnce.Visible)
+        Form.cmdOnce.PerformClick()
+        Assert.Equal({"00 01 00 03 00 00 00 00 00"}, Received(Admitto))
     End Sub
 
     <Fact>
