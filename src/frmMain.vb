@@ -211,29 +211,29 @@ Friend Class frmMain
 
                             ' The vendor ID comes from the text box. The product ID must fall
                             ' within 0x816 to 0x819, the four VALNEMEX_PRODUCT_ID_TYP values.
-                            If (MyHID.DeviceAttributes.VendorID = MyVendorID) And (MyHID.DeviceAttributes.ProductID <= &H819) And (MyHID.DeviceAttributes.ProductID >= &H816) Then
+                            If (MyHID.DeviceAttributes.VendorID = MyVendorID) And (MyHID.DeviceAttributes.ProductID <= VALNEMEX_PRODUCT_ID_TYP.PID_HID) And (MyHID.DeviceAttributes.ProductID >= VALNEMEX_PRODUCT_ID_TYP.PID_CDC_ONLY) Then
                                 Admitto_Config.frmMain.DefInstance.cmdOnce.Show()
                                 ' Re-arms the single removal message in OnDeviceChange for
                                 ' this newly found device.
                                 RemoveMessageSent = False 'VALNEMEX
 
-                                If MyHID.DeviceAttributes.ProductID = &H819 Then
-                                    ' StrDup pads the hex ID to four digits. Hex(&H819) is
+                                If MyHID.DeviceAttributes.ProductID = VALNEMEX_PRODUCT_ID_TYP.PID_HID Then
+                                    ' StrDup pads the hex ID to four digits. Hex(PID_HID) is
                                     ' "819", which gets one "0" and becomes
                                     ' "0819-HID-ADMITTO".
-                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(&H819).Length, "0") + Hex(&H819) + "-HID-ADMITTO")
+                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(VALNEMEX_PRODUCT_ID_TYP.PID_HID).Length, "0") + Hex(VALNEMEX_PRODUCT_ID_TYP.PID_HID) + "-HID-ADMITTO")
                                     lstResults.Items.Add("Es wurde ein ADMITTO  mit HID-Steuerkanal gefunden:")
 
-                                ElseIf MyHID.DeviceAttributes.ProductID = &H818 Then
-                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(&H818).Length, "0") + Hex(&H818) + "-CDC-ADMITTO")
+                                ElseIf MyHID.DeviceAttributes.ProductID = VALNEMEX_PRODUCT_ID_TYP.PID_CDC Then
+                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(VALNEMEX_PRODUCT_ID_TYP.PID_CDC).Length, "0") + Hex(VALNEMEX_PRODUCT_ID_TYP.PID_CDC) + "-CDC-ADMITTO")
                                     lstResults.Items.Add("Es wurde ein ADMITTO mit HID-Steuerkanal gefunden:")
 
-                                ElseIf MyHID.DeviceAttributes.ProductID = &H816 Then
-                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(&H816).Length, "0") + Hex(&H816) + "-CDC-ONLY-ADMITTO")
+                                ElseIf MyHID.DeviceAttributes.ProductID = VALNEMEX_PRODUCT_ID_TYP.PID_CDC_ONLY Then
+                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(VALNEMEX_PRODUCT_ID_TYP.PID_CDC_ONLY).Length, "0") + Hex(VALNEMEX_PRODUCT_ID_TYP.PID_CDC_ONLY) + "-CDC-ONLY-ADMITTO")
                                     lstResults.Items.Add("Es wurde ein CDC-ADMITTO ohne HID-Steuerkanal gefunden:")
 
-                                ElseIf MyHID.DeviceAttributes.ProductID = &H817 Then
-                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(&H817).Length, "0") + Hex(&H817) + "- ADMITTO ohne Steuerkanal")
+                                ElseIf MyHID.DeviceAttributes.ProductID = VALNEMEX_PRODUCT_ID_TYP.PID_HID_ONLY Then
+                                    Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(VALNEMEX_PRODUCT_ID_TYP.PID_HID_ONLY).Length, "0") + Hex(VALNEMEX_PRODUCT_ID_TYP.PID_HID_ONLY) + "- ADMITTO ohne Steuerkanal")
                                     lstResults.Items.Add("Es wurde ein HID-ADMITTO ohne HID-Steuerkanal gefunden:")
                                 Else
                                     Admitto_Config.frmMain.DefInstance.cboProductId.Items.Insert(Index, StrDup(4 - Hex(MyHID.DeviceAttributes.ProductID).Length, "0") + Hex(MyHID.DeviceAttributes.ProductID) + "-kein valnemex-ADMITTO")
