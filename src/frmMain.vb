@@ -155,7 +155,6 @@ Friend Class frmMain
         Try
             ' This holds up to 128 device paths, indexes 0 to 127.
             Dim DevicePathName(127) As String
-            Dim Devicepath As String
             Dim HidGuid As System.Guid
 
             Dim deviceInfo As Boolean
@@ -187,7 +186,6 @@ Friend Class frmMain
 
             'Get the Guid of the HID class.
             HidD_GetHidGuid(HidGuid)
-            Devicepath = HidGuid.ToString 'VALNEMEX Windows System
 
             Result = MyDeviceManagement.FindDeviceFromGuid(HidGuid, DevicePathName)
 
@@ -254,11 +252,11 @@ Friend Class frmMain
                                 MyDeviceDetected = False
                                 ' A handle to a non-matching device is closed at once, so only
                                 ' the matching device keeps HIDHandle open.
-                                Dim r = FileIOApiDeclarations.CloseHandle(HIDHandle)
+                                FileIOApiDeclarations.CloseHandle(HIDHandle)
                             End If
                         Else
                             MyDeviceDetected = False
-                            Dim r = FileIOApiDeclarations.CloseHandle(HIDHandle)
+                            FileIOApiDeclarations.CloseHandle(HIDHandle)
                         End If
                     End If
 
@@ -416,7 +414,7 @@ Friend Class frmMain
                     ' Bit 1 of byte 1 is the bootloader flag and bit 0 the operating mode, so
                     ' both choices share one byte. Example: CDC-Mode (1) with the bootloader
                     ' active (2) gives 3.
-                    ByteArray(1) = CByte(ByteArray(1) + myByte)
+                    ByteArray(1) = ByteArray(1) + myByte
 
                     ' The device receives the combo index, not the rate: 0 to 4 stand for
                     ' 9600, 19200, 38400, 57600 and 115200, in the order InitializeDisplay
@@ -433,7 +431,7 @@ Friend Class frmMain
                     ' Bit 2 of byte 3 carries the stop bits on top of the data bit index in
                     ' bits 0 and 1. Example: 8 data bits (index 3) with 2 stop bits gives 3 +
                     ' 4 = 7.
-                    ByteArray(3) = CByte(ByteArray(3) + myByte)
+                    ByteArray(3) = ByteArray(3) + myByte
 
                     ' Parity goes into bits 3 to 5 of byte 3 as 0x00, 0x08, 0x18, 0x28 or 0x38
                     ' for combo indexes 0 to 4. Example: 8 data bits, 2 stop bits and Even
@@ -451,7 +449,7 @@ Friend Class frmMain
                     End If
                     ' The three fields in byte 3 do not overlap, so adding them equals OR-ing
                     ' them and the sum stays at or below 0x3F.
-                    ByteArray(3) = CByte(ByteArray(3) + myByte)
+                    ByteArray(3) = ByteArray(3) + myByte
 
                     If CByte(cboIfType.SelectedIndex) = 0 Then
                         myByte = 0
